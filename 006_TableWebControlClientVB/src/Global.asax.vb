@@ -1,0 +1,81 @@
+Public Class [Global]
+    Inherits System.Web.HttpApplication
+
+#Region " Component Designer Generated Code "
+
+    ''' <summary>
+    ''' ASP.NET may create several instances of this class, so the constructor can run more than
+    ''' once per application.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Component Designer.
+        InitializeComponent()
+
+    End Sub
+
+    'Required by the Web Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Component Designer
+    'It can be modified using the Component Designer.
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' ASP.NET wires these handlers by their names, so renaming one stops it from firing; all of
+    ''' the bodies here are empty.
+    ''' </summary>
+    Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application is started
+
+    End Sub
+
+    Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session is started
+
+    End Sub
+
+    ''' <summary>
+    ''' Runs for every request, before AuthenticateRequest.
+    ''' </summary>
+    Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires at the beginning of each request
+
+    End Sub
+
+    Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires upon attempting to authenticate the user
+
+    End Sub
+
+    ''' <summary>
+    ''' With an empty body, unhandled errors go on to ASP.NET's default error handling.
+    ''' </summary>
+    Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when an error occurs
+
+    End Sub
+
+    ''' <summary>
+    ''' Raised only for in-process session state.
+    ''' </summary>
+    Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session ends
+
+    End Sub
+
+    ''' <summary>
+    ''' Runs once as the application domain shuts down.
+    ''' </summary>
+    Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application ends
+
+    End Sub
+
+End Class

@@ -1,0 +1,23 @@
+/*
+ * Prints the local host name, then resolves it through DNS and prints each returned address.
+ */
+using System;
+using System.Net;
+
+class MainApp
+{
+  public static void Main()
+  {
+    string hn = Dns.GetHostName();
+    Console.WriteLine("hostname = {0}", hn);
+    IPHostEntry hi = Dns.GetHostByName(hn);
+    Array hl = hi.AddressList;
+    System.Collections.IEnumerator myEnumerator = hl.GetEnumerator();
+    while (myEnumerator.MoveNext())
+    {
+      // The cast is needed because the untyped Array yields object.
+      IPAddress ip = (IPAddress)myEnumerator.Current;
+      Console.WriteLine("Address: {0}", ip);
+    }    
+  }
+}
