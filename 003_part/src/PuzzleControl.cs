@@ -69,6 +69,7 @@ public partial class PuzzleControl : Control
 		} 
 		catch (FileNotFoundException)
 		{
+			state = null;
 		}
 	}
 	public PuzzleControl() 
