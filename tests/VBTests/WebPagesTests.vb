@@ -38,4 +38,20 @@ Public Class WebPagesTests
         Assert.Contains("<span style=""color:Red;"">Hello from the control</span>", page)
     End Sub
 
+    <Fact>
+    Public Sub ClickOnATableCellNamesItInTheLabel()
+        Dim browser As New WebClient()
+        Dim url As String = HostingFixture.Address & "006/WebForm1.aspx"
+        Dim page As String = browser.DownloadString(url)
+        Assert.Contains("<span id=""Label1"">Click a cell of the table</span>", page)
+
+        ' What the cell's onclick posts: the page's view state and the control's event.
+        Dim form As New NameValueCollection()
+        form("__VIEWSTATE") = Regex.Match(page, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value
+        form("__EVENTTARGET") = "WebCustomControl11"
+        form("__EVENTARGUMENT") = Regex.Match(page, "__doPostBack\(&#39;WebCustomControl11&#39;,&#39;(2,3)&#39;\)").Groups(1).Value
+        page = Text.Encoding.UTF8.GetString(browser.UploadValues(url, form))
+        Assert.Contains("<span id=""Label1"">User clicked table cell, row 2, column 3</span>", page)
+    End Sub
+
 End Class
