@@ -1,5 +1,10 @@
+using System;
+using System.Diagnostics;
 using System.Drawing;
 using System.IO;
+using System.Net;
+using System.Text.RegularExpressions;
+using System.Threading;
 using System.Web.UI;
 using Xunit;
 
@@ -14,5 +19,40 @@ public class WebControlTests
 		StringWriter html = new StringWriter();
 		control.RenderControl(new HtmlTextWriter(html));
 		Assert.Equal("<span style=\"color:Green;\">Hello</span>", html.ToString());
+	}
+
+	[Fact]
+	public void ScriptingExampleAsServedHoldsTheBrowserValuesAndEachScriptOnce()
+	{
+		Process server = Process.Start("bash", "\"" + Programs.Root + "/hosting/serve\" 8070");
+		string page;
+		try
+		{
+			WebClient browser = new WebClient();
+			for (int attempt = 1 ; ; attempt++)
+			{
+				try
+				{
+					// A failed request clears the headers, so each attempt sets the browser again.
+					browser.Headers[HttpRequestHeader.UserAgent] = "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.1)";
+					page = browser.DownloadString("http://127.0.0.1:8070/005/Default.aspx");
+					break;
+				}
+				catch (WebException) when (attempt < 120)
+				{
+					Thread.Sleep(500);
+				}
+			}
+		}
+		finally
+		{
+			Process.Start("kill", server.Id.ToString()).WaitForExit();
+		}
+		Assert.Contains("<span onClick=\"__doAlert();\">Browser name = IE6 JavaScript = True VBScript = True " +
+			"EcmaScriptVersion = 1.2</span>", page);
+		Assert.Single(Regex.Matches(page, "alert\\(\"startup script\"\\)"));
+		Assert.Single(Regex.Matches(page, "function __doAlert\\(\\)"));
+		Assert.Single(Regex.Matches(page, "function __ChooseToSubmit\\(\\)"));
+		Assert.Contains("return __ChooseToSubmit();", page);
 	}
 }
