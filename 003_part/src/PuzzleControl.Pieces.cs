@@ -9,7 +9,7 @@ public partial class PuzzleControl
 	private void DissectBitmap(string filename)
 	{
 		// A missing picture throws FileNotFoundException, which the constructors catch.
-		using (Bitmap bitmap = new Bitmap(Image.FromFile(filename)))
+		using (Bitmap bitmap = (Bitmap)Image.FromFile(filename))
 		{
 			sizePiece = new Size(bitmap.Width / size, bitmap.Height / size);
 			pieces = new Bitmap[size, size];
