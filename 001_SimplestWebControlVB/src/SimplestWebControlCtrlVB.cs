@@ -4,6 +4,7 @@
  */
 using System;
 using System.ComponentModel;
+using System.Drawing;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 
@@ -30,9 +31,10 @@ namespace SimplestWebControlVB
 
         protected override void Render(HtmlTextWriter output)
         {
-            // The colour goes out by its known-colour name, so a ForeColor of Red gives a style of
-            // color:Red on the span.
-            output.AddStyleAttribute(HtmlTextWriterStyle.Color, this.ForeColor.ToKnownColor().ToString());
+            // The colour goes out by its HTML name or hex value, so a ForeColor of Red gives a style
+            // of color:Red on the span; an unset ForeColor gives no colour style.
+            if (!this.ForeColor.IsEmpty)
+                output.AddStyleAttribute(HtmlTextWriterStyle.Color, ColorTranslator.ToHtml(this.ForeColor));
             // RenderBeginTag must follow AddStyleAttribute, because it consumes the attributes
             // queued so far.
             output.RenderBeginTag(HtmlTextWriterTag.Span);

@@ -19,6 +19,16 @@ public class WebControlTests
 		StringWriter html = new StringWriter();
 		control.RenderControl(new HtmlTextWriter(html));
 		Assert.Equal("<span style=\"color:Green;\">Hello</span>", html.ToString());
+
+		// A colour with no name goes out as its hex value, and no colour gives no colour style.
+		control.ForeColor = Color.FromArgb(0x12, 0x34, 0x56);
+		html = new StringWriter();
+		control.RenderControl(new HtmlTextWriter(html));
+		Assert.Equal("<span style=\"color:#123456;\">Hello</span>", html.ToString());
+		control.ForeColor = Color.Empty;
+		html = new StringWriter();
+		control.RenderControl(new HtmlTextWriter(html));
+		Assert.Equal("<span>Hello</span>", html.ToString());
 	}
 
 	[Fact]
