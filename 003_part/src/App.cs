@@ -173,6 +173,7 @@ class PuzzleForm : Form
 						return;
 				}
 				Controls.Remove(this.puzzle);
+				this.puzzle.Dispose();
 			}
 
 			this.puzzle = puzzle;

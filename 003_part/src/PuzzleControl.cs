@@ -28,6 +28,7 @@ public partial class PuzzleControl : Control
 	StatusBar status;
 	StatusBarPanel timePanel;
 	Button startStop;
+	System.Windows.Forms.Timer timer;
 
 	/// <summary>
 	/// Positions along which a turning block's pieces travel; DrawTransition picks one index per
@@ -234,15 +235,25 @@ public partial class PuzzleControl : Control
 		startStop.Click += new EventHandler(OnButtonClicked);
 		startStop.MouseMove += new MouseEventHandler(OnButtonMouseMove);
 
-		System.Windows.Forms.Timer t = new System.Windows.Forms.Timer();
-		t.Interval = 500;
-		t.Start();
-		t.Tick += new EventHandler(OnTimer);
+		if (timer != null)
+			timer.Dispose();
+		timer = new System.Windows.Forms.Timer();
+		timer.Interval = 500;
+		timer.Start();
+		timer.Tick += new EventHandler(OnTimer);
 
 		Controls.Add(startStop);
 		Controls.Add(status);
 
 		BackColor = SystemColors.Control;
+	}
+
+	protected override void Dispose(bool disposing)
+	{
+		// The timer is no child control, so it goes with the control here.
+		if (disposing && timer != null)
+			timer.Dispose();
+		base.Dispose(disposing);
 	}
 
 	protected override void OnPaint(PaintEventArgs e) 
@@ -290,7 +301,8 @@ public partial class PuzzleControl : Control
 				puzzleStart.Y + boxPoint.Y * sizePiece.Height + 1,
 				sizePiece.Width * 2 - 3, sizePiece.Height * 2 - 3);
 			
-			g.DrawRectangle(new Pen(Color.Gold, 3), r);
+			using (Pen pen = new Pen(Color.Gold, 3))
+				g.DrawRectangle(pen, r);
 		}
 	}
 
@@ -394,7 +406,8 @@ public partial class PuzzleControl : Control
 		double dy = (double)p.Y - mid.Y;
 
 		double dist = Math.Sqrt(dx * dx + dy * dy);
-		double rad = Math.Asin(dx / dist);
+		// The centre itself has no direction and counts as straight below it.
+		double rad = dist == 0 ? 0 : Math.Asin(dx / dist);
 		// Asin alone only separates left from right, so points above the centre are mirrored;
 		// after the shift, left maps to about 0, below 25, right 50, above 75, so the value falls
 		// as the pointer moves clockwise on screen.
@@ -544,9 +557,12 @@ public partial class PuzzleControl : Control
 	private void AsyncScramble(Object obj) 
 	{
 		state.Scramble(new PuzzleState.ScrambleCallback(ShowScramble));
-		// The timer starts only after the scramble, so animation time is not counted.
-		Resume();	// so our time counts properly
-		startStop.Enabled = true;
+		// The timer starts only after the scramble, so animation time is not counted. The button
+		// belongs to the control's thread, so both steps run there.
+		Invoke(new MethodInvoker(delegate {
+			Resume();	// so our time counts properly
+			startStop.Enabled = true;
+		}));
 	}
 	
 	private void ShowScramble(Point box, bool clockwise) 
@@ -796,7 +812,7 @@ public partial class PuzzleControl : Control
 		public int TurnCount
 		{
 			get {
-				return turnCount++;
+				return turnCount;
 			}
 		}
 

@@ -36,6 +36,16 @@ public class PuzzleControlTests
 			OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, 20, top + 5, 0));
 			OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, 20, top + 5, 0));
 		}
+
+		// The top-left block's centre is the pixel at (20, top + 20).
+		public void PressOnCentreAndDragLeft()
+		{
+			int top = Controls.OfType<StatusBar>().Single().Height;
+			OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, 5, top + 20, 0));
+			OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, 20, top + 20, 0));
+			OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, 5, top + 20, 0));
+			OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, 5, top + 20, 0));
+		}
 	}
 
 	static string Picture(string name)
@@ -85,10 +95,18 @@ public class PuzzleControlTests
 	[Fact]
 	public void StartPuzzleScramblesThenRunsTheTimer()
 	{
+		// The scramble's thread must hand the button back to the control's own thread.
+		Control.CheckForIllegalCrossThreadCalls = true;
 		Puzzle puzzle = new Puzzle(Picture("start"));
+		puzzle.CreateControl();
 		puzzle.Start();
-		for (int i = 0 ; i < 100 && puzzle.Button != "Pause Timer" ; i++)
+		Button button = puzzle.Controls.OfType<Button>().Single();
+		for (int i = 0 ; i < 100 && !button.Enabled ; i++)
+		{
 			Thread.Sleep(100);
+			Application.DoEvents();
+		}
+		Assert.True(button.Enabled);
 		Assert.Equal("Pause Timer", puzzle.Button);
 		Assert.True(puzzle.Started);
 	}
@@ -99,6 +117,15 @@ public class PuzzleControlTests
 		string[] fields = Save(TurnedPuzzle()).Split('\0');
 		// The top-left cell now shows the tile from below it, the one below shows the bottom-right.
 		Assert.Equal(new[] { "0", "1", "1", "1" }, fields.Skip(5).Take(4));
+	}
+
+	[Fact]
+	public void PressingOnTheBlocksCentreAndDraggingAwayDoesNotCrash()
+	{
+		Puzzle puzzle = new Puzzle(Picture("centre"));
+		puzzle.Resume();
+		puzzle.PressOnCentreAndDragLeft();
+		Assert.True(puzzle.Started);
 	}
 
 	[Fact]
