@@ -27,24 +27,15 @@ public class PuzzleControlTests
 			get { return Controls.OfType<Button>().Single().Text; }
 		}
 
-		// Drags from the left of the top-left block's centre to above it: a quarter turn clockwise.
-		public void DragQuarterTurn()
+		// Highlights the top-left block, whose centre is at (20, 20) on the board, then drags
+		// from one board point to another.
+		public void Drag(int fromX, int fromY, int toX, int toY)
 		{
 			int top = Controls.OfType<StatusBar>().Single().Height;
 			OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, 5, top + 20, 0));
-			OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, 5, top + 20, 0));
-			OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, 20, top + 5, 0));
-			OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, 20, top + 5, 0));
-		}
-
-		// The top-left block's centre is the pixel at (20, top + 20).
-		public void PressOnCentreAndDragLeft()
-		{
-			int top = Controls.OfType<StatusBar>().Single().Height;
-			OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, 5, top + 20, 0));
-			OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, 20, top + 20, 0));
-			OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, 5, top + 20, 0));
-			OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, 5, top + 20, 0));
+			OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, fromX, top + fromY, 0));
+			OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, toX, top + toY, 0));
+			OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, toX, top + toY, 0));
 		}
 	}
 
@@ -63,7 +54,8 @@ public class PuzzleControlTests
 	{
 		Puzzle puzzle = new Puzzle(Picture("turned"));
 		puzzle.Resume();
-		puzzle.DragQuarterTurn();
+		// From the left of the centre to above it: a quarter turn clockwise.
+		puzzle.Drag(5, 20, 20, 5);
 		return puzzle;
 	}
 
@@ -124,7 +116,7 @@ public class PuzzleControlTests
 	{
 		Puzzle puzzle = new Puzzle(Picture("centre"));
 		puzzle.Resume();
-		puzzle.PressOnCentreAndDragLeft();
+		puzzle.Drag(20, 20, 5, 20);
 		Assert.True(puzzle.Started);
 	}
 

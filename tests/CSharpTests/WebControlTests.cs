@@ -10,25 +10,26 @@ using Xunit;
 
 public class WebControlTests
 {
+	static string Render(Control control)
+	{
+		StringWriter html = new StringWriter();
+		control.RenderControl(new HtmlTextWriter(html));
+		return html.ToString();
+	}
+
 	[Fact]
 	public void SimplestControlRendersItsTextInASpanWithItsColour()
 	{
 		SimplestWebControlVB.SimplestWebControlCtrlVB control = new SimplestWebControlVB.SimplestWebControlCtrlVB();
 		control.Text = "Hello";
 		control.ForeColor = Color.Green;
-		StringWriter html = new StringWriter();
-		control.RenderControl(new HtmlTextWriter(html));
-		Assert.Equal("<span style=\"color:Green;\">Hello</span>", html.ToString());
+		Assert.Equal("<span style=\"color:Green;\">Hello</span>", Render(control));
 
 		// A colour with no name goes out as its hex value, and no colour gives no colour style.
 		control.ForeColor = Color.FromArgb(0x12, 0x34, 0x56);
-		html = new StringWriter();
-		control.RenderControl(new HtmlTextWriter(html));
-		Assert.Equal("<span style=\"color:#123456;\">Hello</span>", html.ToString());
+		Assert.Equal("<span style=\"color:#123456;\">Hello</span>", Render(control));
 		control.ForeColor = Color.Empty;
-		html = new StringWriter();
-		control.RenderControl(new HtmlTextWriter(html));
-		Assert.Equal("<span>Hello</span>", html.ToString());
+		Assert.Equal("<span>Hello</span>", Render(control));
 	}
 
 	[Fact]
