@@ -10,10 +10,10 @@ public class AddUser
 	    System.Console.WriteLine("usage: AddUser name email pwd");
 	else
 	{
-	    UserManagement foo = new UserManagement();
-	    foo.Url = "http://localhost:8081/bugsdb/UserManagement";
+	    UserManagement userManagement = new UserManagement();
+	    userManagement.Url = "http://localhost:8081/bugsdb/UserManagement";
 	    // Arguments pass in order: name, e-mail, password.
-	    foo.AddUser(args[0], args[1], args[2]);
+	    userManagement.AddUser(args[0], args[1], args[2]);
 	}
     }
 }

@@ -11,17 +11,17 @@ class SecondPersonTransformer
 {
     static void Main(string[] args)
     {
-        XslTransform xt = new XslTransform();
-        xt.Load("person.xslt");
+        XslTransform transform = new XslTransform();
+        transform.Load("person.xslt");
 
-        XmlDocument doc1 = new XmlDocument();
-        doc1.XmlResolver = null;
-        doc1.Load("person.xml");
+        XmlDocument people = new XmlDocument();
+        people.XmlResolver = null;
+        people.Load("person.xml");
 
-        XmlDocument doc2 = new XmlDocument();
+        XmlDocument secondPerson = new XmlDocument();
         // LoadXml throws unless the inner XML has exactly one root element.
-        doc2.LoadXml(doc1.SelectSingleNode("/people/person[2]").InnerXml);
+        secondPerson.LoadXml(people.SelectSingleNode("/people/person[2]").InnerXml);
 
-        xt.Transform(doc2, null, Console.Out);
+        transform.Transform(secondPerson, null, Console.Out);
     }
 }

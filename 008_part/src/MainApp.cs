@@ -8,11 +8,11 @@ class MainApp
 {
   public static void Main()
   {
-    string hn = Dns.GetHostName();
-    Console.WriteLine("hostname = {0}", hn);
-    IPHostEntry hi = Dns.GetHostByName(hn);
-    Array hl = hi.AddressList;
-    System.Collections.IEnumerator myEnumerator = hl.GetEnumerator();
+    string hostName = Dns.GetHostName();
+    Console.WriteLine("hostname = {0}", hostName);
+    IPHostEntry hostEntry = Dns.GetHostByName(hostName);
+    Array addresses = hostEntry.AddressList;
+    System.Collections.IEnumerator myEnumerator = addresses.GetEnumerator();
     while (myEnumerator.MoveNext())
     {
       // The cast is needed because the untyped Array yields object.
