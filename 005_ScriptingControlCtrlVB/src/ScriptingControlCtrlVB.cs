@@ -21,7 +21,7 @@ namespace ScriptingControlCtrlVB {
         public ScriptingControlCtrlVB() {
             // Subscribing in the constructor registers the scripts on every request without any
             // wiring in the hosting page.
-            this.Load += new EventHandler(this.WebCustomControl1_Load);
+            this.Load += new EventHandler(this.ScriptingControlCtrlVB_Load);
         }
         
         // Render
@@ -32,15 +32,15 @@ namespace ScriptingControlCtrlVB {
             // The onClick attribute above is attached to this tag only because AddAttribute is
             // called before RenderBeginTag.
             output.RenderBeginTag("span");
-            output.Write(("Browser name = " 
-                            + (this.Page.Request.Browser.Type + (" JavaScript = " 
-                            + (this.Page.Request.Browser.JavaScript.ToString() + (" VBScript = " 
-                            + (this.Page.Request.Browser.VBScript.ToString() + (" EcmaScriptVersion = " + this.Page.Request.Browser.EcmaScriptVersion.ToString()))))))));
+            output.Write("Browser name = " + this.Page.Request.Browser.Type
+                            + " JavaScript = " + this.Page.Request.Browser.JavaScript.ToString()
+                            + " VBScript = " + this.Page.Request.Browser.VBScript.ToString()
+                            + " EcmaScriptVersion = " + this.Page.Request.Browser.EcmaScriptVersion.ToString());
             output.RenderEndTag();
 
         }
                
-        private void WebCustomControl1_Load(object sender, System.EventArgs e) {
+        private void ScriptingControlCtrlVB_Load(object sender, System.EventArgs e) {
             //The following lines show how startup scripts and client scripts are registered.
             this.Page.RegisterStartupScript("Script1", "<script language=JavaScript> alert(\"startup script\"); </script>");
             this.Page.RegisterClientScriptBlock("ClientScript1", "<script language=\"javascript\"> function __doAlert() {alert(\"I\'ve been clicked\");} </script>");
