@@ -211,11 +211,11 @@ public partial class PuzzleControl : Control
 		name = sb.ToString();
 
 		DissectBitmap(state.Filename);
-		ArrangeComponants();
+		ArrangeComponents();
 		SetupSizeState();
 	}
 
-	private void ArrangeComponants() 
+	private void ArrangeComponents() 
 	{
 		if (status != null)
 			status.Dispose();
@@ -343,8 +343,7 @@ public partial class PuzzleControl : Control
 			FileMode.Open, isf);
 		try 
 		{
-			PuzzleState ps = Deserialize(stream);
-			return ps;
+			return Deserialize(stream);
 		}
 		finally 
 		{
@@ -402,8 +401,8 @@ public partial class PuzzleControl : Control
 		// from boxPoint.
 		mid += (Size)puzzleStart;
 
-		double dx = (double)p.X - mid.X;
-		double dy = (double)p.Y - mid.Y;
+		double dx = p.X - mid.X;
+		double dy = p.Y - mid.Y;
 
 		double dist = Math.Sqrt(dx * dx + dy * dy);
 		// The centre itself has no direction and counts as straight below it.
@@ -416,9 +415,7 @@ public partial class PuzzleControl : Control
 		rad += 1.6;
 
 		// Scales the roughly 0 to 6.34 radian range onto 0 to 100.
-		int pseudoAngle = (int)(rad * 100 / 6.34);
-
-		return pseudoAngle;
+		return (int)(rad * 100 / 6.34);
 	}
 
 	protected override void OnMouseDown(MouseEventArgs e)
@@ -485,25 +482,25 @@ public partial class PuzzleControl : Control
 			boxPoint = Point.Empty;
 
 		// move in the x direction
-		int dir = boxPoint.X;
+		int origin = boxPoint.X;
 		// The origin walks one cell at a time until the pointer's column is the origin or the one
 		// after, so the box moves only when the pointer leaves it; e.g. origin 0 and cell 3 stop
 		// at 2.
-		int s = Math.Sign(p.X - boxPoint.X);
-		while (p.X != dir && p.X != (dir + 1)) 
+		int step = Math.Sign(p.X - boxPoint.X);
+		while (p.X != origin && p.X != (origin + 1)) 
 		{
-			dir += s;
+			origin += step;
 		}
-		p.X = dir;
+		p.X = origin;
 
 		// move in the y direction:
-		dir = boxPoint.Y;
-		s = Math.Sign(p.Y - boxPoint.Y);
-		while (p.Y != dir && p.Y != (dir + 1)) 
+		origin = boxPoint.Y;
+		step = Math.Sign(p.Y - boxPoint.Y);
+		while (p.Y != origin && p.Y != (origin + 1)) 
 		{
-			dir += s;
+			origin += step;
 		}
-		p.Y = dir;
+		p.Y = origin;
 
 		// and now see if we moved:
 		if (alwaysUpdate || (p != boxPoint && drawBox)) 
@@ -841,13 +838,13 @@ public partial class PuzzleControl : Control
 			{
 				int x = rand.Next(size - 1);
 				int y = rand.Next(size - 1);
-				bool wayUp = rand.Next(2) == 0;
+				bool clockwise = rand.Next(2) == 0;
 				Point p = new Point(x, y);
 				// The callback runs before Turn so the animation starts from the pieces' old
 				// places.
 				if (callback != null)
-					callback(p, wayUp);
-				Turn(new Point(x, y), wayUp);
+					callback(p, clockwise);
+				Turn(p, clockwise);
 			}
 			turnCount = 0;
 		}
